@@ -42,6 +42,30 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+        
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("False")>  _
+        Public Property ErrorLog() As Boolean
+            Get
+                Return CType(Me("ErrorLog"),Boolean)
+            End Get
+            Set
+                Me("ErrorLog") = value
+            End Set
+        End Property
+        
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+        Public Property ErrorLogFolder() As String
+            Get
+                Return CType(Me("ErrorLogFolder"),String)
+            End Get
+            Set
+                Me("ErrorLogFolder") = value
+            End Set
+        End Property
     End Class
 End Namespace
 
