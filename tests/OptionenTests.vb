@@ -7,6 +7,10 @@ Public Class OptionenTests
     Private Shared Function Start(ByVal errorLog As Boolean, ByVal folder As String) As Optionen
         MySettings.Default.ErrorLog = errorLog
         MySettings.Default.ErrorLogFolder = folder
+        Return Start()
+    End Function
+
+    Private Shared Function Start() As Optionen
         MyProject.Forms.Optionen = Nothing ' a window a failed test left open
         Dim form As Optionen = MyProject.Forms.Optionen
         form.Show()
@@ -113,9 +117,7 @@ Public Class OptionenTests
         Assert.True(form.IsDisposed)
         Assert.True(MySettings.Default.ErrorLog)
         Assert.Equal(Existing, MySettings.Default.ErrorLogFolder)
-        form = MyProject.Forms.Optionen
-        form.Show()
-        Application.DoEvents()
+        form = Start()
         Assert.True(form.CheckBoxNoErrorStop.Checked)
         Assert.Equal(Existing, form.TextBoxErrorLog.Text)
         form.Close()
