@@ -88,22 +88,20 @@ Public Class OptionenTests
     <Fact>
     Public Sub ClickingTheFolderOpensThePicker()
         Dim form As Optionen = Start(True, Existing)
-        Dim click = Sub() GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form.TextBoxErrorLog, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
-        Dim picked = Answer("OK")
-        click()
-        Assert.NotNull(picked())
+        Dim pick = Sub(ByVal button As String)
+                       Dim picker = Answer(button)
+                       GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form.TextBoxErrorLog, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+                       Assert.NotNull(picker())
+                   End Sub
+        pick("OK")
         Assert.Equal(Existing, form.TextBoxErrorLog.Text)
 
         form.TextBoxErrorLog.Text = Missing
-        picked = Answer("OK")
-        click()
-        Assert.NotNull(picked())
+        pick("OK")
         Assert.Equal(ProgramFolder, form.TextBoxErrorLog.Text)
 
         form.TextBoxErrorLog.Text = Missing
-        picked = Answer("Cancel")
-        click()
-        Assert.NotNull(picked())
+        pick("Cancel")
         Assert.Equal(Missing, form.TextBoxErrorLog.Text)
         form.Close()
     End Sub
